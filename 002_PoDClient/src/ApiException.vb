@@ -1,0 +1,54 @@
+''' <summary>
+''' Base of the five service error types, so catching ApiException catches them all.
+''' </summary>
+Public Class ApiException
+    Inherits Exception
+    ''' <summary>
+    ''' Friend constructors let only this assembly raise these; other code can only catch them.
+    ''' </summary>
+    Friend Sub New(strMessage As String)
+        MyBase.New(strMessage)
+    End Sub
+End Class
+
+Public Class ApiExceptionBadRequest
+    Inherits ApiException
+    Friend Sub New(strMessage As String)
+        MyBase.New(strMessage)
+    End Sub
+
+End Class
+
+Public Class ApiExceptionInternalServerError
+    Inherits ApiException
+    Public ReadOnly Property Type As String
+    Friend Sub New(strType As String, strMessage As String)
+        MyBase.New(strMessage)
+        ' Type is a ReadOnly auto-property, so it can only be set here through its backing field.
+        Me._Type = strType
+    End Sub
+
+End Class
+
+Public Class ApiExceptionNotFound
+    Inherits ApiException
+    Friend Sub New(strMessage As String)
+        MyBase.New(strMessage)
+    End Sub
+
+End Class
+
+Public Class ApiExceptionOther
+    Inherits ApiException
+    Friend Sub New(strMessage As String)
+        MyBase.New(strMessage)
+    End Sub
+
+End Class
+
+Public Class ApiExceptionUnauthorized
+    Inherits ApiException
+    Friend Sub New(strMessage As String)
+        MyBase.New(strMessage)
+    End Sub
+End Class
