@@ -82,24 +82,24 @@ Public Class LocalPendingDelivery
         With drReader
             _OrderID = CInt(.Item(oOrdinals.PendingDeliveryID))
             Me._PendingDelivery = New PendingDelivery() With {
-                    .PendingDeliveryID = CInt(.Item(oOrdinals.PendingDeliveryID)),
-                    .VehicleID = If(.IsDBNull(oOrdinals.VehicleID), CType(Nothing, Integer?), CInt(.Item(oOrdinals.VehicleID))),
-                    .VehicleName = If(.IsDBNull(oOrdinals.VehicleName), CType(Nothing, String), .Item(oOrdinals.VehicleName)),
-                    .OrderDate = CDate(.Item(oOrdinals.OrderDate)),
-                    .Priority = CInt(.Item(oOrdinals.Priority)),
-                    .CompanyName = CStr(.Item(oOrdinals.CompanyName)),
-                    .DeliveryAddress = CompositAddress(CStr(.Item(oOrdinals.CompanyAddress)), CStr(.Item(oOrdinals.SuburbName)),
-                                                       CStr(.Item(oOrdinals.StateName)), CStr(.Item(oOrdinals.Postcode))),
-                    .Instructions = CStr(.Item(oOrdinals.Instructions)),
-                    .OrderNumber = CStr(.Item(oOrdinals.OrderNumber)),
-                    .InvoiceNumber = CStr(.Item(oOrdinals.InvoiceNumber)),
-                    .OrderHookCount = CInt(.Item(oOrdinals.HookCount)),
-                    .OrderCartonCount = CInt(.Item(oOrdinals.CartonCount)),
+                    .PendingDeliveryID = CInt(drReader.Item(oOrdinals.PendingDeliveryID)),
+                    .VehicleID = If(drReader.IsDBNull(oOrdinals.VehicleID), CType(Nothing, Integer?), CInt(drReader.Item(oOrdinals.VehicleID))),
+                    .VehicleName = If(drReader.IsDBNull(oOrdinals.VehicleName), CType(Nothing, String), drReader.Item(oOrdinals.VehicleName)),
+                    .OrderDate = CDate(drReader.Item(oOrdinals.OrderDate)),
+                    .Priority = CInt(drReader.Item(oOrdinals.Priority)),
+                    .CompanyName = CStr(drReader.Item(oOrdinals.CompanyName)),
+                    .DeliveryAddress = CompositAddress(CStr(drReader.Item(oOrdinals.CompanyAddress)), CStr(drReader.Item(oOrdinals.SuburbName)),
+                                                       CStr(drReader.Item(oOrdinals.StateName)), CStr(drReader.Item(oOrdinals.Postcode))),
+                    .Instructions = CStr(drReader.Item(oOrdinals.Instructions)),
+                    .OrderNumber = CStr(drReader.Item(oOrdinals.OrderNumber)),
+                    .InvoiceNumber = CStr(drReader.Item(oOrdinals.InvoiceNumber)),
+                    .OrderHookCount = CInt(drReader.Item(oOrdinals.HookCount)),
+                    .OrderCartonCount = CInt(drReader.Item(oOrdinals.CartonCount)),
                     .OrderTrayCount = 0,
                     .OrderOtherCount = 0,
                     .SignatureRequired = ssServerSettings.PendingDeliveriesTaskSignatureRequired,
-                    .GroupName = If(ssServerSettings.PendingDeliveriesEnableCompanyGrouping AndAlso Not .IsDBNull(oOrdinals.VendorNo),
-                                    GetGroupName(CStr(.Item(oOrdinals.VendorNo)), rGroupNameRegex), Nothing)}
+                    .GroupName = If(ssServerSettings.PendingDeliveriesEnableCompanyGrouping AndAlso Not drReader.IsDBNull(oOrdinals.VendorNo),
+                                    GetGroupName(CStr(drReader.Item(oOrdinals.VendorNo)), rGroupNameRegex), Nothing)}
         End With
     End Sub
 

@@ -103,14 +103,16 @@ Public Class PendingDeliveriesTask
                 intAdds += 1
             End If
         Next
-        ' Web records with no local match are deleted.
-        For Each webHash In webHashList
-            If Not localPendingDeliveryDictionary.ContainsKey(webHash.ID) Then
-                'Web record does not exist in local database, so add to delete list
-                pendingDeliveryIDsToDelete.Add(webHash.ID)
-                intDeletes += 1
-            End If
-        Next
+        ' Web records with no local match are deleted, when deletes are enabled for this server.
+        If m_ssServerSettings.PendingDeliveriesEnableDelete Then
+            For Each webHash In webHashList
+                If Not localPendingDeliveryDictionary.ContainsKey(webHash.ID) Then
+                    'Web record does not exist in local database, so add to delete list
+                    pendingDeliveryIDsToDelete.Add(webHash.ID)
+                    intDeletes += 1
+                End If
+            Next
+        End If
 
         'Delete orders from website
         LogDebug("Deleting {0} pending deliveries from website", pendingDeliveryIDsToDelete.Count)

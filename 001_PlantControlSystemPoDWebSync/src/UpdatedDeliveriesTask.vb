@@ -15,6 +15,15 @@ Public Class UpdatedDeliveriesTask
     End Sub
 
     ''' <summary>
+    ''' Count updates are switched on by their own pending-deliveries flag.
+    ''' </summary>
+    Protected Overrides ReadOnly Property EnabledSettingName As String
+        Get
+            Return NameOf(ServerSettings.PendingDeliveriesEnableCountUpdate)
+        End Get
+    End Property
+
+    ''' <summary>
     ''' The first run is 5 seconds after scheduling. Later runs follow every
     ''' PendingDeliveriesTaskIntervalSeconds.
     ''' </summary>

@@ -15,7 +15,7 @@ Public Class Employee
 
 		Dim abytSalt(intSize - 1) As Byte
 
-		Using cspRNG As New Security.Cryptography.RNGCryptoServiceProvider
+		Using cspRNG As New System.Security.Cryptography.RNGCryptoServiceProvider
 
 			cspRNG.GetBytes(abytSalt)
 
@@ -27,7 +27,7 @@ Public Class Employee
 
 	Private Shared Function GeneratePasswordHash(ByVal strPassword As String, ByVal abytPasswordSalt As Byte()) As Byte()
 
-		Using md5Service As New Security.Cryptography.MD5CryptoServiceProvider
+		Using md5Service As New System.Security.Cryptography.MD5CryptoServiceProvider
 
 			Dim abytPassword As Byte() = System.Text.Encoding.ASCII.GetBytes(strPassword)
 			Dim abytPasswordWithSalt As Byte() = ConcatByteArrays(abytPassword, abytPasswordSalt)

@@ -1,0 +1,7 @@
+#!/usr/bin/env bash
+# Builds everything and runs the tests under Mono.
+set -euo pipefail
+cd "$(dirname "$0")"
+dotnet build PlantControlSystemPoDWebSync.slnx -nologo -v q
+packages=$(dotnet nuget locals global-packages -l | sed "s/^global-packages: //")
+xvfb-run -a mono "$packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe" tests/bin/Debug/net48/Tests.dll

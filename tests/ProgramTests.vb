@@ -1,0 +1,104 @@
+Imports System.Drawing
+Imports System.IO
+Imports PlantControlSystemPoDWebSync
+Imports PoDClient
+Imports Valtatia.Logging
+
+''' <summary>
+''' Collects the log lines written while a test runs.
+''' </summary>
+Public Class LogCapture
+    Implements ILogListener, IDisposable
+
+    Public ReadOnly Lines As New List(Of String)
+
+    Public Sub New()
+        Log.AddListener(Me)
+    End Sub
+
+    Public Sub WriteLine(lvlLevel As LogLevel, strLine As String) Implements ILogListener.WriteLine
+        SyncLock Lines
+            Lines.Add(strLine)
+        End SyncLock
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Log.RemoveListener(Me)
+    End Sub
+End Class
+
+Public Class ProgramTests
+
+    ''' <summary>
+    ''' A task's timer starts only when its flag is on: the class name plus "Enabled", or for
+    ''' UpdatedDeliveriesTask PendingDeliveriesEnableCountUpdate.
+    ''' </summary>
+    <Fact>
+    Public Sub ScheduleStartsOnlyWhenTheTaskIsEnabled()
+        Dim ssServer As New ServerSettings With {.Name = "Enable rule", .EmployeesTaskEnabled = False, .VehiclesTaskEnabled = True,
+                                                 .PendingDeliveriesTaskEnabled = True, .PendingDeliveriesEnableCountUpdate = False}
+        Using lcLog As New LogCapture
+            For Each tskTask As TaskBase In {New EmployeesTask, New VehiclesTask, New UpdatedDeliveriesTask}
+                Using tskTask
+                    tskTask.Init(ssServer)
+                    tskTask.InitSchedule()
+                End Using
+            Next
+
+            Assert.Contains(lcLog.Lines, Function(l) l.Contains("[Enable rule] [Employees] Disabled"))
+            Assert.Contains(lcLog.Lines, Function(l) l.Contains("[Enable rule] [Vehicles] Scheduled every 3600 seconds"))
+            Assert.Contains(lcLog.Lines, Function(l) l.Contains("[Enable rule] [Updated Deliveries] Disabled"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SettingsAreWrittenAndReadBack()
+        Dim csSettings As New clsSettings With {.ApiUrl = "http://127.0.0.1:5/", .LogLevel = LogLevel.Warning}
+        csSettings.Servers.Add(New ServerSettings With {.Name = "Plant 1", .SmsConnectionString = "Data Source=x", .GpsTaskLastGpsDataID = 42})
+        csSettings.SaveSettings()
+
+        Dim csLoaded As clsSettings = clsSettings.LoadSettings()
+
+        Assert.Equal("http://127.0.0.1:5/", csLoaded.ApiUrl)
+        Assert.Equal(LogLevel.Warning, csLoaded.LogLevel)
+        Assert.Equal("Plant 1", csLoaded.Servers.Single().Name)
+        Assert.Equal("Data Source=x", csLoaded.Servers.Single().SmsConnectionString)
+        Assert.Equal(42, csLoaded.Servers.Single().GpsTaskLastGpsDataID)
+        Assert.True(csLoaded.Servers.Single().PaymentTypesTaskEnabled)
+    End Sub
+
+    ''' <summary>
+    ''' A 20x20 record with one stroke from (2, 2) to (17, 2): black stroke, grey guide line at three
+    ''' quarters of the height, white elsewhere.
+    ''' </summary>
+    <Fact>
+    Public Sub SignatureIsDrawnAsPng()
+        Dim abytRecord As Byte() = {20, 0, 20, 0, 2, 2 << 2, &H0, 17, 2 << 2, &H10}
+
+        Using bmpImage As New Bitmap(New MemoryStream(ConvertSignatureToImageBytes(abytRecord)))
+            Assert.Equal(New Size(20, 20), bmpImage.Size)
+            Assert.True(bmpImage.GetPixel(10, 2).R < 100)
+            Assert.Equal(&H80, CInt(bmpImage.GetPixel(10, 15).R))
+            Assert.Equal(255, CInt(bmpImage.GetPixel(10, 9).R))
+        End Using
+
+        Using bmpBlank As New Bitmap(New MemoryStream(ConvertSignatureToImageBytes(Nothing)))
+            Assert.Equal(New Size(464, 196), bmpBlank.Size)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PendingDeliveryHashIgnoresTheOldHashAndFollowsTheData()
+        Dim pdDelivery As New PendingDelivery With {.PendingDeliveryID = 7, .CompanyName = "Shop", .OrderCartonCount = 3}
+        Dim abytFirst As Byte() = LocalPendingDelivery.GenerateHash(pdDelivery)
+
+        pdDelivery.Hash = {1, 2, 3}
+        Assert.Equal(abytFirst, LocalPendingDelivery.GenerateHash(pdDelivery))
+        Assert.Null(pdDelivery.Hash)
+        Assert.Equal(16, abytFirst.Length)
+
+        pdDelivery.Items.Add(New PendingDeliveryItem With {.ProductEAN = "000000000123"})
+        Assert.NotEqual(abytFirst, LocalPendingDelivery.GenerateHash(pdDelivery))
+    End Sub
+
+End Class
