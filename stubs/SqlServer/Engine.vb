@@ -127,6 +127,7 @@ Public Class Engine
         Dim mtCreate As Match = Regex.Match(strSql, "^CREATE\s+TABLE\s+(\S+)\s*\((.*)\)$", OPTIONS)
         If Not mtCreate.Success Then Return strSql
         Dim strTable As String = mtCreate.Groups(1).Value
+        m_dicIdentities.Remove(Unbracket(strTable))
         Dim lstDefinitions As List(Of String) = SplitTopLevel(mtCreate.Groups(2).Value, ","c)
         Dim strIdentity As String = Nothing
         For intDefinition As Integer = 0 To lstDefinitions.Count - 1
