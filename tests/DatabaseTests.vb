@@ -4,13 +4,13 @@ Imports PlantControlSystemPoDWebSync
 Imports Valtatia.Logging
 
 ''' <summary>
-''' The program's database work against the SQL Server stand-in, on fresh PCS and SMS databases that
-''' hold only [Config].
+''' Starts the SQL Server stand-in with fresh PCS and SMS databases that hold only [Config], and a
+''' server whose connection strings point at them.
 ''' </summary>
-Public Class DatabaseTests
+Public MustInherit Class DatabaseFixture
     Implements IDisposable
 
-    Private ReadOnly m_strFolder As String = Path.Combine(Path.GetTempPath(), "sqltest-" & Guid.NewGuid().ToString("N"))
+    Protected ReadOnly m_strFolder As String = Path.Combine(Path.GetTempPath(), "sqltest-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly m_siServer As StandIn
     Protected ReadOnly Server As ServerSettings
 
@@ -27,7 +27,7 @@ Public Class DatabaseTests
         Return "Data Source=127.0.0.1," & m_siServer.Port & ";Initial Catalog=" & strDatabase & ";User ID=sa;Password=x;Connect Timeout=10"
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
         SqlConnection.ClearAllPools()
         m_siServer.Dispose()
         Directory.Delete(m_strFolder, True)
@@ -41,6 +41,52 @@ Public Class DatabaseTests
             End Using
         End Using
     End Function
+
+    Protected Sub Upgrade()
+        DatabaseUpgrade.UpgradeDatabasePCS(Server.PcsConnectionString, "Test")
+        DatabaseUpgrade.UpgradeDatabaseSMS(Server.SmsConnectionString, "Test")
+    End Sub
+
+    Protected Sub Execute(strConnection As String, strSql As String, ParamArray aobjValues As Object())
+        Using scConnection As New SqlConnection(strConnection)
+            scConnection.Open()
+            Using scCommand As New SqlCommand(strSql, scConnection)
+                For intValue As Integer = 0 To aobjValues.Length - 1
+                    scCommand.Parameters.AddWithValue("@p" & intValue, aobjValues(intValue))
+                Next
+                scCommand.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Orders 1 and 3 delivered today (3 not ready), order 2 four days ago, all by vehicle 1
+    ''' (ABC123) to company 1 (Vendor No V42); order 1 has a delivery address of its own and two
+    ''' scans, one of them for another customer.
+    ''' </summary>
+    Protected Sub InsertPendingDeliveryData()
+        Dim strSms As String = Server.SmsConnectionString
+        Execute(strSms, "INSERT INTO [State] ([StateName]) VALUES ('VIC')")
+        Execute(strSms, "INSERT INTO [Suburb] ([SuburbName], [SuburbPostcode]) VALUES ('Carlton', '3053')")
+        Execute(strSms, "INSERT INTO [Company] ([CompanyName], [CompanyAddress], [SuburbID], [StateID], [VendorNo]) VALUES ('Shop', '1 Main St', 1, 1, 'V42')")
+        Execute(strSms, "INSERT INTO [Vehicle] ([CarPlate]) VALUES ('ABC123')")
+        For Each intOrder In {1, 2, 3}
+            Execute(strSms, "INSERT INTO [Orders] ([CompanyID], [OrderNo], [OrderAccountID], [OrderHookCount], [OrderCartonCount], [OrderInactive]) VALUES (1, @p0, 'INV', 2, 5, @p1)",
+                    "PO" & intOrder, intOrder <> 3)
+        Next
+        Execute(strSms, "INSERT INTO [Delivery] ([DeliveryDate], [VehicleID]) VALUES (@p0, 1)", Date.Today)
+        Execute(strSms, "INSERT INTO [Delivery] ([DeliveryDate], [VehicleID]) VALUES (@p0, 1)", Date.Today.AddDays(-4))
+        Execute(strSms, "INSERT INTO [DeliveryDetails] ([DeliveryID], [OrderID], [DeliveryPriority]) VALUES (1, 1, 1), (2, 2, 1), (1, 3, 2)")
+        Execute(strSms, "INSERT INTO [OrdersDelivery] ([OrderID], [OrderDeliveryFirstName], [OrderDeliveryLastName], [OrderDeliveryCompanyName], [OrderDeliveryAddress1], [OrderDeliveryAddress2], [OrderDeliveryCity], [OrderDeliveryState], [OrderDeliveryPostcode]) VALUES (1, 'Ann', 'Lee', 'Cafe', 'Shop 2', '5 High St', 'Fitzroy', 'VIC', '3065')")
+        Execute(Server.PcsConnectionString, "INSERT INTO [Transaction] ([fldTrasnactionNote], [fldTransactionCustomer], [fldProductEAN], [fldExternalSerial]) VALUES ('Order No: 1 / Customer: Shop', 'Shop', '123', '0112345678901234567'), ('Order No: 1 / Customer: Other', 'Shop', '456', NULL), ('Picked', 'Shop', '789', NULL)")
+    End Sub
+End Class
+
+''' <summary>
+''' The program's database work against the SQL Server stand-in.
+''' </summary>
+Public Class DatabaseTests
+    Inherits DatabaseFixture
 
     <Fact>
     Public Sub UpgradeCreatesTheSchemaOnceAndRecordsTheVersion()
@@ -58,23 +104,6 @@ Public Class DatabaseTests
         Assert.Equal(strVersion, Scalar(Server.SmsConnectionString, "SELECT [fldConfigValue] FROM [Config] WHERE [fldConfigKey] = 'ProofOfDeliverySyncVersion'"))
         Assert.Equal(0, Scalar(Server.PcsConnectionString, "SELECT COUNT(*) FROM [Transaction]"))
         Assert.Equal(0, Scalar(Server.SmsConnectionString, "SELECT COUNT(*) FROM [Orders]"))
-    End Sub
-
-    Private Sub Upgrade()
-        DatabaseUpgrade.UpgradeDatabasePCS(Server.PcsConnectionString, "Test")
-        DatabaseUpgrade.UpgradeDatabaseSMS(Server.SmsConnectionString, "Test")
-    End Sub
-
-    Protected Sub Execute(strConnection As String, strSql As String, ParamArray aobjValues As Object())
-        Using scConnection As New SqlConnection(strConnection)
-            scConnection.Open()
-            Using scCommand As New SqlCommand(strSql, scConnection)
-                For intValue As Integer = 0 To aobjValues.Length - 1
-                    scCommand.Parameters.AddWithValue("@p" & intValue, aobjValues(intValue))
-                Next
-                scCommand.ExecuteNonQuery()
-            End Using
-        End Using
     End Sub
 
     ''' <summary>
@@ -153,20 +182,7 @@ Public Class DatabaseTests
     <Fact>
     Public Sub PendingDeliveriesAreLoadedWithTheirItems()
         Upgrade()
-        Dim strSms As String = Server.SmsConnectionString
-        Execute(strSms, "INSERT INTO [State] ([StateName]) VALUES ('VIC')")
-        Execute(strSms, "INSERT INTO [Suburb] ([SuburbName], [SuburbPostcode]) VALUES ('Carlton', '3053')")
-        Execute(strSms, "INSERT INTO [Company] ([CompanyName], [CompanyAddress], [SuburbID], [StateID], [VendorNo]) VALUES ('Shop', '1 Main St', 1, 1, 'V42')")
-        Execute(strSms, "INSERT INTO [Vehicle] ([CarPlate]) VALUES ('ABC123')")
-        For Each intOrder In {1, 2, 3}
-            Execute(strSms, "INSERT INTO [Orders] ([CompanyID], [OrderNo], [OrderAccountID], [OrderHookCount], [OrderCartonCount], [OrderInactive]) VALUES (1, @p0, 'INV', 2, 5, @p1)",
-                    "PO" & intOrder, intOrder <> 3)
-        Next
-        Execute(strSms, "INSERT INTO [Delivery] ([DeliveryDate], [VehicleID]) VALUES (@p0, 1)", Date.Today)
-        Execute(strSms, "INSERT INTO [Delivery] ([DeliveryDate], [VehicleID]) VALUES (@p0, 1)", Date.Today.AddDays(-4))
-        Execute(strSms, "INSERT INTO [DeliveryDetails] ([DeliveryID], [OrderID], [DeliveryPriority]) VALUES (1, 1, 1), (2, 2, 1), (1, 3, 2)")
-        Execute(strSms, "INSERT INTO [OrdersDelivery] ([OrderID], [OrderDeliveryFirstName], [OrderDeliveryLastName], [OrderDeliveryCompanyName], [OrderDeliveryAddress1], [OrderDeliveryAddress2], [OrderDeliveryCity], [OrderDeliveryState], [OrderDeliveryPostcode]) VALUES (1, 'Ann', 'Lee', 'Cafe', 'Shop 2', '5 High St', 'Fitzroy', 'VIC', '3065')")
-        Execute(Server.PcsConnectionString, "INSERT INTO [Transaction] ([fldTrasnactionNote], [fldTransactionCustomer], [fldProductEAN], [fldExternalSerial]) VALUES ('Order No: 1 / Customer: Shop', 'Shop', '123', '0112345678901234567'), ('Order No: 1 / Customer: Other', 'Shop', '456', NULL), ('Picked', 'Shop', '789', NULL)")
+        InsertPendingDeliveryData()
 
         LocalPendingDelivery.PopulatePcsTransactionOrderIDs(Server)
         Assert.Equal(2, Scalar(Server.PcsConnectionString, "SELECT COUNT(*) FROM [Transaction] WHERE [fldTransactionOrderID] = 1"))
