@@ -150,7 +150,7 @@ Public Class PhotosTask
         End If
 
         If lstDescription.Count > 0 Then
-            LogInfo("Returns sync result: " & String.Join(", ", lstDescription.ToArray()) & ".")
+            LogInfo("Photo sync result: " & String.Join(", ", lstDescription.ToArray()) & ".")
         End If
     End Sub
 End Class

@@ -4,8 +4,8 @@
 '
 '   mono SqlServer.exe PORT DATAFOLDER [NAME=script.sql ...]
 '
-' A NAME=script.sql argument runs that T-SQL script, through the same translation, on a database
-' whose file does not exist yet.
+' A NAME=script.sql argument runs that T-SQL script (batches split by GO lines, -- comment lines
+' left out), through the same translation, on a database whose file does not exist yet.
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
@@ -29,7 +29,7 @@ Module Program
             If Not File.Exists(DatabaseFile(strName)) Then
                 Using scnDb As SqliteConnection = OpenDatabase(strName)
                     Dim engScript As New Engine(scnDb)
-                    For Each strBatch In Text.RegularExpressions.Regex.Split(File.ReadAllText(strArg.Substring(intEquals + 1)), "^\s*GO\s*$",
+                    For Each strBatch In Text.RegularExpressions.Regex.Split(Text.RegularExpressions.Regex.Replace(File.ReadAllText(strArg.Substring(intEquals + 1)), "^\s*--.*$", "", Text.RegularExpressions.RegexOptions.Multiline), "^\s*GO\s*$",
                                                                               Text.RegularExpressions.RegexOptions.Multiline Or Text.RegularExpressions.RegexOptions.IgnoreCase)
                         If strBatch.Trim().Length > 0 Then engScript.Execute(strBatch, New Dictionary(Of String, Object))
                     Next
