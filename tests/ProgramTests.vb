@@ -22,6 +22,12 @@ Public Class LogCapture
         End SyncLock
     End Sub
 
+    Public Function Has(strText As String) As Boolean
+        SyncLock Lines
+            Return Lines.Any(Function(l) l.Contains(strText))
+        End SyncLock
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Log.RemoveListener(Me)
     End Sub

@@ -239,7 +239,10 @@ Public Class TaskTests
         Using lcLog As New LogCapture
             Dim ssdDaemon As New SyncServiceDaemon
             ssdDaemon.OnStart()
-            Threading.Thread.Sleep(8000)
+            Dim swWait As Stopwatch = Stopwatch.StartNew()
+            While Not lcLog.Has("[Vehicles] Vehicle sync result") AndAlso swWait.Elapsed.TotalSeconds < 30
+                Threading.Thread.Sleep(200)
+            End While
             ssdDaemon.OnStop()
 
             Dim lstScheduled = lcLog.Lines.Where(Function(l) l.Contains("Scheduled every")).ToList()
