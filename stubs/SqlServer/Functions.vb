@@ -8,14 +8,6 @@ Public Module SqlFunctions
         Next
     End Sub
 
-    Private Function ToDate(objValue As Object) As Date
-        Return Values.ToDate(objValue)
-    End Function
-
-    Private Function Format(dtValue As Date) As String
-        Return dtValue.ToString(Values.DATE_FORMAT, Globalization.CultureInfo.InvariantCulture)
-    End Function
-
     ''' <summary>
     ''' LEN(text): the length without trailing spaces.
     ''' </summary>
@@ -47,7 +39,7 @@ Public Module SqlFunctions
     Public Class GetDateFunction
         Inherits SqliteFunction
         Public Overrides Function Invoke(aobjArgs As Object()) As Object
-            Return Format(Date.Now)
+            Return Values.ToText(Date.Now)
         End Function
     End Class
 
@@ -59,15 +51,15 @@ Public Module SqlFunctions
         Inherits SqliteFunction
         Public Overrides Function Invoke(aobjArgs As Object()) As Object
             If aobjArgs(1) Is Nothing OrElse TypeOf aobjArgs(1) Is DBNull OrElse aobjArgs(2) Is Nothing OrElse TypeOf aobjArgs(2) Is DBNull Then Return Nothing
-            Dim dtValue As Date = ToDate(aobjArgs(2))
+            Dim dtValue As Date = Values.ToDate(aobjArgs(2))
             Dim intNumber As Integer = CInt(Convert.ToInt64(aobjArgs(1)))
             Select Case CStr(aobjArgs(0)).ToLowerInvariant()
-                Case "year", "yy", "yyyy" : Return Format(dtValue.AddYears(intNumber))
-                Case "month", "mm", "m" : Return Format(dtValue.AddMonths(intNumber))
-                Case "day", "dd", "d" : Return Format(dtValue.AddDays(intNumber))
-                Case "hour", "hh" : Return Format(dtValue.AddHours(intNumber))
-                Case "minute", "mi", "n" : Return Format(dtValue.AddMinutes(intNumber))
-                Case "second", "ss", "s" : Return Format(dtValue.AddSeconds(intNumber))
+                Case "year", "yy", "yyyy" : Return Values.ToText(dtValue.AddYears(intNumber))
+                Case "month", "mm", "m" : Return Values.ToText(dtValue.AddMonths(intNumber))
+                Case "day", "dd", "d" : Return Values.ToText(dtValue.AddDays(intNumber))
+                Case "hour", "hh" : Return Values.ToText(dtValue.AddHours(intNumber))
+                Case "minute", "mi", "n" : Return Values.ToText(dtValue.AddMinutes(intNumber))
+                Case "second", "ss", "s" : Return Values.ToText(dtValue.AddSeconds(intNumber))
             End Select
             Throw New NotSupportedException("DATEADD part " & CStr(aobjArgs(0)))
         End Function
@@ -81,8 +73,8 @@ Public Module SqlFunctions
         Inherits SqliteFunction
         Public Overrides Function Invoke(aobjArgs As Object()) As Object
             If aobjArgs(1) Is Nothing OrElse TypeOf aobjArgs(1) Is DBNull OrElse aobjArgs(2) Is Nothing OrElse TypeOf aobjArgs(2) Is DBNull Then Return Nothing
-            Dim dtStart As Date = ToDate(aobjArgs(1))
-            Dim dtEnd As Date = ToDate(aobjArgs(2))
+            Dim dtStart As Date = Values.ToDate(aobjArgs(1))
+            Dim dtEnd As Date = Values.ToDate(aobjArgs(2))
             Select Case CStr(aobjArgs(0)).ToLowerInvariant()
                 Case "year", "yy", "yyyy" : Return CLng(dtEnd.Year - dtStart.Year)
                 Case "month", "mm", "m" : Return CLng((dtEnd.Year - dtStart.Year) * 12 + dtEnd.Month - dtStart.Month)

@@ -458,7 +458,7 @@ Public Module Values
     Public Function ToSqlite(objValue As Object) As Object
         Select Case True
             Case objValue Is Nothing : Return DBNull.Value
-            Case TypeOf objValue Is Date : Return DirectCast(objValue, Date).ToString(DATE_FORMAT, Globalization.CultureInfo.InvariantCulture)
+            Case TypeOf objValue Is Date : Return ToText(objValue)
             Case TypeOf objValue Is Decimal : Return CDbl(DirectCast(objValue, Decimal))
             Case TypeOf objValue Is Guid : Return objValue.ToString()
             Case TypeOf objValue Is Boolean : Return If(CBool(objValue), 1L, 0L)
