@@ -328,11 +328,11 @@ Public Class WarehouseApi
     End Function
 
     Public Async Function UpdatePendingDeliveryHashAsync(intPendingDeliveryID As Integer, abytHash As Byte()) As Task
-        Await Requestors.ExecutePutAsync(ApiUrl, "API/V2/Warehouse/PendingDeliveries/" & intPendingDeliveryID & "/hash", ApiKey, GetTemporalKey(), abytHash)
+        Await Requestors.ExecutePutAsync(ApiUrl, "API/V2/Warehouse/PendingDeliveries/" & intPendingDeliveryID & "/hash", ApiKey, Await GetTemporalKeyAsync(), abytHash)
     End Function
 
     Public Async Function UpdatePendingDeliveryHashListAsync(lstHashes As List(Of PendingDeliveryHash)) As Task
-        Await Requestors.ExecutePutAsync(ApiUrl, "API/V2/Warehouse/PendingDeliveries/HashList", ApiKey, GetTemporalKey(), lstHashes)
+        Await Requestors.ExecutePutAsync(ApiUrl, "API/V2/Warehouse/PendingDeliveries/HashList", ApiKey, Await GetTemporalKeyAsync(), lstHashes)
     End Function
 
     Public Async Function DeletePendingDeliveryAsync(intPendingDeliveryID As Integer) As Task
