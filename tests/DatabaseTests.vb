@@ -60,7 +60,7 @@ Public MustInherit Class DatabaseFixture
     End Sub
 
     ''' <summary>
-    ''' Orders 1 and 3 delivered today (3 not ready), order 2 four days ago, all by vehicle 1
+    ''' Orders 1 and 3 delivered today (3 inactive), order 2 four days ago, all by vehicle 1
     ''' (ABC123) to company 1 (Vendor No V42); order 1 has a delivery address of its own and two
     ''' scans, one of them for another customer.
     ''' </summary>
@@ -72,7 +72,7 @@ Public MustInherit Class DatabaseFixture
         Execute(strSms, "INSERT INTO [Vehicle] ([CarPlate]) VALUES ('ABC123')")
         For Each intOrder In {1, 2, 3}
             Execute(strSms, "INSERT INTO [Orders] ([CompanyID], [OrderNo], [OrderAccountID], [OrderHookCount], [OrderCartonCount], [OrderInactive]) VALUES (1, @p0, 'INV', 2, 5, @p1)",
-                    "PO" & intOrder, intOrder <> 3)
+                    "PO" & intOrder, intOrder = 3)
         Next
         Execute(strSms, "INSERT INTO [Delivery] ([DeliveryDate], [VehicleID]) VALUES (@p0, 1)", Date.Today)
         Execute(strSms, "INSERT INTO [Delivery] ([DeliveryDate], [VehicleID]) VALUES (@p0, 1)", Date.Today.AddDays(-4))
@@ -172,6 +172,15 @@ Public Class DatabaseTests
 
             Call New SmsPhoto With {.VehicleID = 1, .EmployeeID = 2, .InvoiceNo = "INV2", .TimeStamp = Date.Now, .Image = {7}}.SavePhoto(Nothing, scConnection)
             Assert.Equal({CByte(7)}, SmsPhoto.LoadAll(scConnection).Single().Image)
+
+            ' A file that can't be written rolls the row back; the same photo saves once the folder is there.
+            Dim strLater As String = Path.Combine(m_strFolder, "later")
+            Dim sphRetry As New SmsPhoto With {.InvoiceNo = "INV3", .TimeStamp = Date.Now, .Image = {5}}
+            Assert.ThrowsAny(Of IOException)(Sub() sphRetry.SavePhoto(strLater, scConnection))
+            Directory.CreateDirectory(strLater)
+            sphRetry.SavePhoto(strLater, scConnection)
+            Assert.Equal({CByte(5)}, File.ReadAllBytes(Path.Combine(strLater, "Photo-" & sphRetry.PhotoID & ".blob")))
+            Assert.Equal(2, SmsPhoto.GetCount(scConnection))
         End Using
     End Sub
 
@@ -200,6 +209,11 @@ Public Class DatabaseTests
         Assert.Equal("000000000123", piItem.ProductEAN)
         Assert.Equal("0112345678901234567", piItem.FullBarcode)
         Assert.Equal(16, pdDelivery.Hash.Length)
+
+        ' Order 1 also on yesterday's delivery: its scans are read once.
+        Execute(Server.SmsConnectionString, "INSERT INTO [Delivery] ([DeliveryDate], [VehicleID]) VALUES (@p0, 1)", Date.Today.AddDays(-1))
+        Execute(Server.SmsConnectionString, "INSERT INTO [DeliveryDetails] ([DeliveryID], [OrderID], [DeliveryPriority]) VALUES (3, 1, 1)")
+        Assert.Single(LocalPendingDelivery.Load(Server).SelectMany(Function(l) l.PendingDelivery.Items))
     End Sub
 
 End Class

@@ -74,6 +74,35 @@ Public Class ProgramTests
     End Sub
 
     ''' <summary>
+    ''' A settings file that can't be read is logged and kept; the program starts on the defaults.
+    ''' </summary>
+    <Fact>
+    Public Sub AnUnreadableSettingsFileIsLoggedAndKept()
+        Dim strFile As String = Path.Combine(Path.GetDirectoryName(clsSettings.LogPath), "Settings.xml")
+        File.WriteAllText(strFile, "<clsSettings>")
+        Using lcLog As New LogCapture
+            modMain.Main()
+            Assert.Contains(lcLog.Lines, Function(l) l.Contains("Failed to load settings"))
+        End Using
+        Assert.Equal("<clsSettings>", File.ReadAllText(strFile))
+    End Sub
+
+    ''' <summary>
+    ''' While a task runs from the debug window, the daemon can't be started.
+    ''' </summary>
+    <Fact>
+    Public Sub DebugWindowKeepsTheDaemonOffWhileATaskRuns()
+        Settings = New clsSettings
+        Settings.Servers.Add(New ServerSettings With {.Name = "Plant 1"})
+        Using frmWindow As New frmDebug
+            frmWindow.Show()
+            frmWindow.butUploadVehicles.PerformClick()
+            Assert.False(frmWindow.cmbServer.Enabled)
+            Assert.False(frmWindow.butDaemon.Enabled)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' A 20x20 record with one stroke from (2, 2) to (17, 2): black stroke, grey guide line at three
     ''' quarters of the height, white elsewhere.
     ''' </summary>

@@ -134,11 +134,12 @@ Public Class TaskTests
     <Fact>
     Public Sub DevicesAreAddedAndRenamed()
         Execute(Server.SmsConnectionString, "INSERT INTO [PoDDevice] ([DeviceID], [DeviceName]) VALUES (9, 'Van 9')")
-        StartWeb("""Devices"": [{""DeviceID"": 9, ""Name"": ""Van Nine""}, {""DeviceID"": 10, ""Name"": ""Van 10""}]")
+        StartWeb("""Devices"": [{""DeviceID"": 9, ""Name"": ""Van Nine""}, {""DeviceID"": 10, ""Name"": ""Фургон 10""}]")
 
         Assert.Contains(Run(Of DeviceTask)(), Function(l) l.Contains("1 new devices, 1 updated devices"))
         Assert.Equal(1, Rows("SELECT COUNT(*) FROM [PoDDevice] WHERE [DeviceName] = 'Van Nine'"))
         Assert.Equal(2, Rows("SELECT COUNT(*) FROM [PoDDevice]"))
+        Assert.Equal("Фургон 10", Scalar(Server.SmsConnectionString, "SELECT [DeviceName] FROM [PoDDevice] WHERE [DeviceID] = 10"))
     End Sub
 
     ''' <summary>
@@ -161,6 +162,8 @@ Public Class TaskTests
         Assert.Equal(2, Rows("SELECT COUNT(*) FROM [DeliveryEventItems]"))
         Assert.Equal(1, Rows("SELECT COUNT(*) FROM [DeliveryEventPayment] WHERE [PaymentAmount] = 10.5"))
         Assert.Equal(1, Rows("SELECT COUNT(*) FROM [Photos] WHERE [DeliveryEventID] = 1 AND [InvoiceNo] = 'INV1' AND [VehicleID] = 1"))
+        ' Both stamps are 02:00 UTC, stored in the server's local time (test.sh sets a zone that isn't UTC).
+        Assert.Equal(Scalar(Server.SmsConnectionString, "SELECT [DeliveryAcceptTimestamp] FROM [DeliveryEvent]"), Scalar(Server.SmsConnectionString, "SELECT [TimeStamp] FROM [Photos]"))
         Assert.Empty(Web("CompletedDeliveries"))
         Assert.Empty(Web("CompletedDeliveryPhotos"))
     End Sub

@@ -147,6 +147,7 @@ Public Class CompletedDeliveriesTask
                                 Next
 
                                 'Insert photos
+                                Dim intDeliveryPhotos As Integer = 0
                                 For Each webApiPhoto In webApiPhotos
                                     Dim smsVehicle As SmsVehicle
 
@@ -170,7 +171,7 @@ Public Class CompletedDeliveriesTask
                                         ' The order's OrderAccountID is stored as the photo's
                                         ' InvoiceNo.
                                         smsPhoto.InvoiceNo = smsOrder.OrderAccountID
-                                        smsPhoto.TimeStamp = webApiPhoto.TimestampUTC
+                                        smsPhoto.TimeStamp = DateTime.SpecifyKind(webApiPhoto.TimestampUTC, DateTimeKind.Utc).ToLocalTime
                                         smsPhoto.Image = webApiPhoto.ImageData
                                         smsPhoto.DeliveryEventID = smsDeliveryEvent.DeliveryEventID
                                         smsPhoto.ReturnID = Nothing
@@ -178,11 +179,13 @@ Public Class CompletedDeliveriesTask
 
                                         smsPhoto.SavePhoto(sPhotoPath, smsConnection, smsTransaction)
 
-                                        intPhotos += 1
+                                        intDeliveryPhotos += 1
                                     End If
                                 Next
 
                                 smsTransaction.Commit()
+                                ' Counted only once they are committed.
+                                intPhotos += intDeliveryPhotos
                             End Using
 
                             LogInfo("Downloaded completed delivery " & waApiCompletedDelivery.CompletedDeliveryID & " for OrderID " & smsPendingDelivery.OrderID)

@@ -134,7 +134,7 @@ INNER JOIN [State] st ON st.[StateID] = c.[StateID]
 INNER JOIN [Vehicle] v ON v.[VehicleID] = d.[VehicleID]
 LEFT JOIN [OrdersDelivery] od ON od.[OrderID] = o.[OrderID]
 WHERE d.[DeliveryDate] >= DATEADD(DAY, -3, DATEADD(dd, DATEDIFF(dd, 0, GETDATE()), 0))
-AND o.[OrderInactive] = 1
+AND o.[OrderInactive] = 0
 ORDER BY d.[DeliveryDate], d.[VehicleID], dd.[DeliveryPriority]"
         Dim lstLocalPendingDeliveries As List(Of LocalPendingDelivery)
 
@@ -198,8 +198,9 @@ AND CHARINDEX(' / Customer: ', [fldTrasnactionNote], 11) > 0"
         Try
             Using dt As New DataTable()
                 dt.Columns.Add("OrderID", GetType(Integer))
-                For Each lpdDelivery In lstLocalPendingDeliveries
-                    dt.Rows.Add(lpdDelivery.OrderID)
+                ' Each order ID once, so an order on two deliveries does not get its items twice.
+                For Each intOrderID In dicOrders.Keys
+                    dt.Rows.Add(intOrderID)
                 Next
                 Using sbc As New SqlBulkCopy(scConnection, SqlBulkCopyOptions.Default, stTransaction)
                     sbc.DestinationTableName = "#Source"

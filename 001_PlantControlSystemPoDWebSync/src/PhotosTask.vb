@@ -82,7 +82,7 @@ Public Class PhotosTask
                         ' Standalone photos get an empty InvoiceNo and no DeliveryEventID, since
                         ' they belong to no order or delivery.
                         smsImage.InvoiceNo = String.Empty
-                        smsImage.TimeStamp = webApiPhoto.TimestampUTC
+                        smsImage.TimeStamp = DateTime.SpecifyKind(webApiPhoto.TimestampUTC, DateTimeKind.Utc).ToLocalTime
                         ' Unlike completed-delivery photos, there is no check for empty ImageData
                         ' here.
                         smsImage.Image = webApiPhoto.ImageData

@@ -78,6 +78,7 @@ Public Class ReturnsTask
 
                         LogDebug("Created ReturnID " & smsReturn.ReturnID)
 
+                        Dim intReturnPhotos As Integer = 0
                         For Each webApiPhoto In webApiPhotos
                             If webApiPhoto.ImageData IsNot Nothing AndAlso webApiPhoto.ImageData.Length > 0 Then
                                 Dim smsPhoto As New SmsPhoto
@@ -85,7 +86,7 @@ Public Class ReturnsTask
                                 smsPhoto.VehicleID = fnFindVehicle(webApiPhoto.VehicleID, webApiPhoto.VehicleName)?.VehicleID
                                 smsPhoto.EmployeeID = webApiPhoto.EmployeeID
                                 smsPhoto.InvoiceNo = smsReturn.InvoiceNo
-                                smsPhoto.TimeStamp = webApiPhoto.TimestampUTC
+                                smsPhoto.TimeStamp = DateTime.SpecifyKind(webApiPhoto.TimestampUTC, DateTimeKind.Utc).ToLocalTime
                                 smsPhoto.Image = webApiPhoto.ImageData
                                 smsPhoto.DeliveryEventID = Nothing
                                 smsPhoto.ReturnID = smsReturn.ReturnID
@@ -93,11 +94,13 @@ Public Class ReturnsTask
 
                                 smsPhoto.SavePhoto(strPhotoStorePath, smsConnection, smsTransaction)
 
-                                intPhotos += 1
+                                intReturnPhotos += 1
                             End If
                         Next
 
                         smsTransaction.Commit()
+                        ' Counted only once they are committed.
+                        intPhotos += intReturnPhotos
                     End Using
 
                     LogInfo("Downloaded return " & waApiReturn.ReturnedItemID)

@@ -18,7 +18,7 @@ Partial Public Class SmsCompany
     ''' CompanyID setter is the one exception.
     ''' </summary>
     Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
-    Public Const SQLTIMEOUT As Integer = 30000
+    Public Const SQLTIMEOUT As Integer = 30
     ''' <summary>
     ''' No column listed in EscapedSelectFields uses this name, so it cannot collide with a real
     ''' field.

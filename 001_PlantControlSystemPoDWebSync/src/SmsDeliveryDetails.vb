@@ -10,7 +10,7 @@ Public Class SmsDeliveryDetails
     ''' <summary>
     ''' CommandTimeout is in seconds.
     ''' </summary>
-    Public Const SQLTIMEOUT As Integer = 30000
+    Public Const SQLTIMEOUT As Integer = 30
 
     Private m_intDeliveryID As Integer
     Private m_intOrderID As Integer

@@ -9,10 +9,10 @@ Public Class SmsDeliveryEvent
 Implements INotifyPropertyChanged
 #Region "Member Declarations"
     ''' <summary>
-    ''' CommandTimeout counts seconds, so 30000 lets each command run for about 8 hours 20 minutes
-    ''' before it is cancelled.
+    ''' CommandTimeout counts seconds, so each command may run for 30 seconds before it is
+    ''' cancelled.
     ''' </summary>
-    Public Const SQLTIMEOUT As Integer = 30000
+    Public Const SQLTIMEOUT As Integer = 30
     ''' <summary>
     ''' This name is used in three places: as a DataTable column, as a temp-table column, and in the
     ''' MERGE update condition. The temp-table DDL writes the name out literally, so any rename has

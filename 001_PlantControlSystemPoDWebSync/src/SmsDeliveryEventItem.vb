@@ -120,10 +120,9 @@ Public Class SmsDeliveryEventItem
 #Region "Protected fields & methods"
 
   ''' <summary>
-  ''' CommandTimeout is measured in seconds, so each command here may run for up to 30000 s, about 8
-  ''' h 20 min.
+  ''' CommandTimeout is measured in seconds, so each command here may run for up to 30 s.
   ''' </summary>
-  Public Const SQLTIMEOUT As Integer = 30000
+  Public Const SQLTIMEOUT As Integer = 30
   Protected Const BULK_MERGE_MODIFIED_FLAG_FIELD As String = "__MODIFIED__"
 
   Public Shared ReadOnly EscapedSelectFields As String() = {"[DeliveryEventItemID]", "[DeliveryEventID]", "[ItemIdentifier]"}

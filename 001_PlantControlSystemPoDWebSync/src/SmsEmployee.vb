@@ -10,7 +10,7 @@ Public Class SmsEmployee
     ''' <summary>
     ''' CommandTimeout is in seconds.
     ''' </summary>
-    Public Const SQLTIMEOUT As Integer = 30000
+    Public Const SQLTIMEOUT As Integer = 30
 
     Private m_intEmployeeID As Integer
     Private m_strEmployeeFirstName As String

@@ -16,7 +16,7 @@ Partial Public Class SmsOrder
     ''' As a Public Const, this value is copied into every assembly that uses it at compile time.
     ''' Changing it takes effect in another assembly only after that assembly is rebuilt.
     ''' </summary>
-    Public Const SQLTIMEOUT As Integer = 30000
+    Public Const SQLTIMEOUT As Integer = 30
     ''' <summary>
     ''' A Protected Const, so only this class and types derived from it can see it. Its text is
     ''' compiled into each use in the same way as SQLTIMEOUT.

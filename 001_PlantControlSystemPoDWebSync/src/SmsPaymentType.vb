@@ -16,10 +16,10 @@ Public Class SmsPaymentType
     Implements INotifyPropertyChanged
 
     ''' <summary>
-    ''' CommandTimeout is measured in seconds, so every command here may run for 30000 s, about 8 h
-    ''' 20 min, before it times out.
+    ''' CommandTimeout is measured in seconds, so every command here may run for 30 s before it
+    ''' times out.
     ''' </summary>
-    Public Const SQLTIMEOUT As Integer = 30000
+    Public Const SQLTIMEOUT As Integer = 30
     ''' <summary>
     ''' This name must match the [__MODIFIED__] column in the #Source DDL and the DataTable column,
     ''' because the bulk copy maps columns by name and the MERGE tests this column.

@@ -11,9 +11,9 @@ Public Class SmsPhoto
 
 #Region "Constants"
 	''' <summary>
-	''' CommandTimeout counts seconds, so 30000 gives each command about 8 hours 20 minutes.
+	''' CommandTimeout counts seconds, so 30 gives each command 30 seconds.
 	''' </summary>
-	Public Const SQLTIMEOUT As Integer = 30000
+	Public Const SQLTIMEOUT As Integer = 30
 
 	''' <summary>
 	''' Column in #Source that tells the MERGE whether a matched row should be updated.
@@ -510,17 +510,27 @@ Public Class SmsPhoto
 		' Save writes only for new or dirty records; for a clean record the row keeps its stored
 		' image while the file is still written.
 		Dim abytTemp = Image
+		Dim blnWasNew As Boolean = m_blnIsNew, blnWasDirty As Boolean = m_blnIsDirty
 		m_abytImage = Nothing
 
 		If stTransaction Is Nothing Then
 			' BeginTransaction requires scConnection to be open already.
 			Using trnTransaction As SqlTransaction = scConnection.BeginTransaction()
-				Save(scConnection, trnTransaction)
-				' The file is written after Save, so a new record's PhotoID is known, and before
-				' Commit, so a failed write leaves the transaction uncommitted when it is
-				' disposed. PhotoID 42 gives Photo-42.blob under strPhotoStorePath.
-				IO.File.WriteAllBytes(IO.Path.Combine(strPhotoStorePath, "Photo-" & PhotoID & ".blob"), abytTemp)
-				trnTransaction.Commit()
+				Try
+					Save(scConnection, trnTransaction)
+					' The file is written after Save, so a new record's PhotoID is known, and before
+					' Commit, so a failed write leaves the transaction uncommitted when it is
+					' disposed. PhotoID 42 gives Photo-42.blob under strPhotoStorePath.
+					IO.File.WriteAllBytes(IO.Path.Combine(strPhotoStorePath, "Photo-" & PhotoID & ".blob"), abytTemp)
+					trnTransaction.Commit()
+				Catch
+					' The rollback leaves no row, so the record goes back to its unsaved state and
+					' keeps its image for another try.
+					m_abytImage = abytTemp
+					m_blnIsNew = blnWasNew
+					m_blnIsDirty = blnWasDirty
+					Throw
+				End Try
 			End Using
 		Else
 			' Nothing is committed here; if the caller rolls back, the file written below stays on

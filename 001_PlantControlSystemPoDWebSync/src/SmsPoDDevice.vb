@@ -11,8 +11,8 @@ Public Class SmsPoDDevice
 	''' <summary>
 	''' The standard timeout type queries (without bulk data transfers).
 	''' </summary>
-	''' <remarks>30 seconds, in milliseconds.</remarks>
-	Public Const SQLTIMEOUT As Integer = 30000
+	''' <remarks>30 seconds; CommandTimeout counts seconds.</remarks>
+	Public Const SQLTIMEOUT As Integer = 30
 
 	''' <summary>
 	''' The name of the MODIFIED flag column used in bulk MERGE operations.
@@ -550,7 +550,7 @@ Public Class SmsPoDDevice
 		' The server fills __RecordIndex__ in upload order, starting at 0, so the first record of
 		' the array gets 0 and the third gets 2. It is the only link from an OUTPUT row back to a
 		' source record. __MODIFIED__ is NOT NULL, so every uploaded row must carry the flag.
-		Dim strCmd As String = "CREATE TABLE [#Source] ([DeviceID] INT, [DeviceName] VARCHAR(MAX), [LastTimestampUTC] DATETIME2(7), [LastLongitude] DECIMAL(29,9), [LastLatitude] DECIMAL(29,9), [__RecordIndex__] BIGINT IDENTITY(0, 1), [__MODIFIED__] BIT NOT NULL)"
+		Dim strCmd As String = "CREATE TABLE [#Source] ([DeviceID] INT, [DeviceName] NVARCHAR(MAX), [LastTimestampUTC] DATETIME2(7), [LastLongitude] DECIMAL(29,9), [LastLatitude] DECIMAL(29,9), [__RecordIndex__] BIGINT IDENTITY(0, 1), [__MODIFIED__] BIT NOT NULL)"
 		Using scCommand As New SqlCommand(strCmd, scConnection, stTransaction)
 			scCommand.CommandTimeout = SQLTIMEOUT
 			scCommand.ExecuteNonQuery()
@@ -790,7 +790,7 @@ Public Class SmsPoDDevice
 			.CommandTimeout = SQLTIMEOUT
 		}
 		scCommand.Parameters.Add("@DeviceID", SqlDbType.Int)
-		scCommand.Parameters.Add("@DeviceName", SqlDbType.VarChar)
+		scCommand.Parameters.Add("@DeviceName", SqlDbType.NVarChar)
 		scCommand.Parameters.Add("@LastTimestampUTC", SqlDbType.DateTime2)
 		scCommand.Parameters.Add("@LastLongitude", SqlDbType.Decimal)
 		scCommand.Parameters.Add("@LastLatitude", SqlDbType.Decimal)
@@ -813,7 +813,7 @@ Public Class SmsPoDDevice
 			.CommandTimeout = SQLTIMEOUT
 		}
 		scCommand.Parameters.Add("@DeviceID", SqlDbType.Int)
-		scCommand.Parameters.Add("@DeviceName", SqlDbType.VarChar)
+		scCommand.Parameters.Add("@DeviceName", SqlDbType.NVarChar)
 		scCommand.Parameters.Add("@LastTimestampUTC", SqlDbType.DateTime2)
 		scCommand.Parameters.Add("@LastLongitude", SqlDbType.Decimal)
 		scCommand.Parameters.Add("@LastLatitude", SqlDbType.Decimal)
@@ -1313,7 +1313,7 @@ Public Class SmsPoDDevice
 	''' <param name="scConnection">An open database connection to use.</param>
 	''' <param name="stTransaction">The optional transaction to use.</param>
 	Protected Shared Async Function CreateMergeSourceTempTableAsync(scConnection As SqlConnection, stTransaction As SqlTransaction) As Task
-		Dim strCmd As String = "CREATE TABLE [#Source] ([DeviceID] INT, [DeviceName] VARCHAR(MAX), [LastTimestampUTC] DATETIME2(7), [LastLongitude] DECIMAL(29,9), [LastLatitude] DECIMAL(29,9), [__RecordIndex__] BIGINT IDENTITY(0, 1), [__MODIFIED__] BIT NOT NULL)"
+		Dim strCmd As String = "CREATE TABLE [#Source] ([DeviceID] INT, [DeviceName] NVARCHAR(MAX), [LastTimestampUTC] DATETIME2(7), [LastLongitude] DECIMAL(29,9), [LastLatitude] DECIMAL(29,9), [__RecordIndex__] BIGINT IDENTITY(0, 1), [__MODIFIED__] BIT NOT NULL)"
 		Using scCommand As New SqlCommand(strCmd, scConnection, stTransaction)
 			scCommand.CommandTimeout = SQLTIMEOUT
 			Await scCommand.ExecuteNonQueryAsync()

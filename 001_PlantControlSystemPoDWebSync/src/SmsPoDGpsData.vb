@@ -8,9 +8,9 @@ Public Class SmsPoDGpsData
   Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
   ''' <summary>
-  ''' CommandTimeout is measured in seconds, so 30000 allows a command about 8 hours 20 minutes.
+  ''' CommandTimeout is measured in seconds, so 30 allows a command 30 seconds.
   ''' </summary>
-  Public Const SQLTIMEOUT As Integer = 30000
+  Public Const SQLTIMEOUT As Integer = 30
 
   ''' <summary>
   ''' This name must match the #Source column, the DataTable column and the MERGE condition. Bulk

@@ -16,9 +16,9 @@ Public Class SmsReturn
 
 
 	''' <summary>
-	''' CommandTimeout is measured in seconds, so 30000 allows about 8.3 hours per command.
+	''' CommandTimeout is measured in seconds, so 30 allows 30 seconds per command.
 	''' </summary>
-	Public Const SQLTIMEOUT As Integer = 30000
+	Public Const SQLTIMEOUT As Integer = 30
 
 	''' <summary>
 	''' This is the name of the extra column in both the upload DataTable and #Source. A row's value

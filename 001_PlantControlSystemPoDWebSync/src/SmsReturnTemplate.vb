@@ -29,9 +29,9 @@ Public Class SmsReturnTemplate
 #Region " Constants "
 
 	''' <summary>
-	''' CommandTimeout counts seconds, so this is 30000 s, about 8 hours 20 minutes.
+	''' CommandTimeout counts seconds, so this is 30 s.
 	''' </summary>
-	Public Const SQLTIMEOUT As Integer = 30000
+	Public Const SQLTIMEOUT As Integer = 30
 
 	''' <summary>
 	''' Must equal the column name in the #Source CREATE TABLE and in CreateBulkMergeTable, because

@@ -10,7 +10,7 @@ Public Class SmsVehicle
     ''' <summary>
     ''' CommandTimeout is in seconds.
     ''' </summary>
-    Public Const SQLTIMEOUT As Integer = 30000
+    Public Const SQLTIMEOUT As Integer = 30
 
     Private m_intVehicleID As Integer
     Private m_strCarPlate As String

@@ -44,12 +44,18 @@ Public Class SyncServiceDaemon
     Public Sub OnStop()
         Valtatia.Logging.Log.LogInfo("Stopping daemon")
 
+        ' Waits for a start attempt that is running and keeps the mutex, so no retry tick starts
+        ' tasks after the schedules below are stopped.
+        If Not m_mStartupMutex Is Nothing Then m_mStartupMutex.WaitOne()
+
         StopSchedules()
 
-        If Not m_mStartupMutex Is Nothing Then
-            m_mStartupMutex.Dispose()
-            m_mStartupMutex = Nothing
-        End If
+        SyncLock Me
+            If Not m_mStartupMutex Is Nothing Then
+                m_mStartupMutex.Dispose()
+                m_mStartupMutex = Nothing
+            End If
+        End SyncLock
 
         If Not m_tStartupTimer Is Nothing Then
             m_tStartupTimer.Dispose()
@@ -60,7 +66,13 @@ Public Class SyncServiceDaemon
     End Sub
 
     Private Sub StartupTimerElapsed()
-        If m_mStartupMutex.WaitOne(0) Then
+        ' A tick that comes during or after OnStop finds the mutex taken or gone and does nothing.
+        Dim blnOwned As Boolean
+        SyncLock Me
+            blnOwned = m_mStartupMutex IsNot Nothing AndAlso m_mStartupMutex.WaitOne(0)
+        End SyncLock
+
+        If blnOwned Then
             Try
                 TryStart()
 
@@ -68,7 +80,8 @@ Public Class SyncServiceDaemon
                 ' after a failed attempt.
                 m_tStartupTimer.Dispose()
                 m_tStartupTimer = Nothing
-            Catch
+            Catch e As Exception
+                Valtatia.Logging.Log.LogWarning("Error starting service tasks, will retry. Error: " & e.GetType().Name & ": " & e.Message)
             Finally
                 m_mStartupMutex.ReleaseMutex()
             End Try

@@ -287,6 +287,9 @@ Public Class frmDebug
 
         butConfig.Enabled = False
 
+        ' The daemon can't be started while the task runs.
+        butDaemon.Enabled = False
+
         gbCompany.Enabled = False
         gbWarehouse.Enabled = False
 
@@ -334,6 +337,8 @@ Public Class frmDebug
         cmbServer.Enabled = True
 
         butConfig.Enabled = True
+
+        butDaemon.Enabled = True
 
         gbCompany.Enabled = True
         gbWarehouse.Enabled = True

@@ -14,16 +14,24 @@ Public Module modMain
         Log.LogInfo("PoD Web Sync Service")
         Log.LogInfo("Version " & My.Application.Info.Version.ToString)
 
+        Dim blnKeepFile As Boolean
+
         Try
             ' A missing or unreadable settings file falls back to defaults.
             Settings = clsSettings.LoadSettings()
-        Catch ex As Exception
+        Catch ex As IO.FileNotFoundException
             'Settings do not exist
             Settings = New clsSettings
+        Catch ex As Exception
+            ' The file is there but can't be read: the error is logged and the file is kept, not
+            ' overwritten with the defaults.
+            Log.LogError("Failed to load settings, using defaults", ex)
+            Settings = New clsSettings
+            blnKeepFile = True
         End Try
 
         ' Saving straight away writes the defaults out when no settings file existed.
-        Settings.SaveSettings()
+        If Not blnKeepFile Then Settings.SaveSettings()
         'Override log level based on settings
         m_fllListener.MinLogLevel = Settings.LogLevel
 

@@ -30,6 +30,10 @@ Public Class SqlType
     Public Kind As Kinds
     Public Precision As Integer = 18
     Public Scale As Integer
+    ''' <summary>
+    ''' A VARCHAR, CHAR or TEXT column: its text goes out in the collation's code page (1252).
+    ''' </summary>
+    Public Ansi As Boolean
 
     Public Sub New(kndKind As Kinds, Optional intPrecision As Integer = 18, Optional intScale As Integer = 0)
         Kind = kndKind
@@ -62,7 +66,8 @@ Public Class SqlType
             Case "DATETIME2" : Return New SqlType(Kinds.DateTime2, 0, If(intArg1 >= 0, intArg1, 7))
             Case "DATE" : Return New SqlType(Kinds.Date)
             Case "UNIQUEIDENTIFIER" : Return New SqlType(Kinds.Guid)
-            Case "VARCHAR", "NVARCHAR", "CHAR", "NCHAR", "TEXT", "NTEXT" : Return New SqlType(Kinds.String)
+            Case "VARCHAR", "CHAR", "TEXT" : Return New SqlType(Kinds.String) With {.Ansi = True}
+            Case "NVARCHAR", "NCHAR", "NTEXT" : Return New SqlType(Kinds.String)
             Case "VARBINARY", "BINARY", "IMAGE", "BLOB" : Return New SqlType(Kinds.Binary)
         End Select
         Return Nothing
@@ -198,7 +203,7 @@ Public Class TdsWriter
             Case SqlType.Kinds.DateTime2 : U8(&H2A) : U8(stType.Scale)
             Case SqlType.Kinds.Date : U8(&H28)
             Case SqlType.Kinds.Guid : U8(&H24) : U8(16)
-            Case SqlType.Kinds.String : U8(&HE7) : U16(&HFFFF) : Bytes(Collation)
+            Case SqlType.Kinds.String : U8(If(stType.Ansi, &HA7, &HE7)) : U16(&HFFFF) : Bytes(Collation)
             Case SqlType.Kinds.Binary : U8(&HA5) : U16(&HFFFF)
         End Select
     End Sub
@@ -248,7 +253,7 @@ Public Class TdsWriter
             Case SqlType.Kinds.Guid
                 U8(16) : Bytes(If(TypeOf objValue Is Guid, DirectCast(objValue, Guid), Guid.Parse(objValue.ToString())).ToByteArray())
             Case SqlType.Kinds.String
-                Plp(Encoding.Unicode.GetBytes(Values.ToText(objValue)))
+                Plp(If(stType.Ansi, Encoding.GetEncoding(1252), Encoding.Unicode).GetBytes(Values.ToText(objValue)))
             Case SqlType.Kinds.Binary
                 Plp(If(TypeOf objValue Is Byte(), DirectCast(objValue, Byte()), Encoding.UTF8.GetBytes(objValue.ToString())))
         End Select
