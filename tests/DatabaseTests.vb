@@ -180,7 +180,7 @@ Public Class DatabaseTests
             Directory.CreateDirectory(strLater)
             sphRetry.SavePhoto(strLater, scConnection)
             Assert.Equal({CByte(5)}, File.ReadAllBytes(Path.Combine(strLater, "Photo-" & sphRetry.PhotoID & ".blob")))
-            Assert.Equal(2, SmsPhoto.GetCount(scConnection))
+            Assert.Equal(2, SmsPhoto.LoadAll(scConnection).Count)
         End Using
     End Sub
 

@@ -239,13 +239,13 @@ Public Class SmsPhoto
 
 	''' <summary>
 	''' Columns are read by position, so the query must return them in the order of
-	''' EscapedSelectFields. VehicleID, EmployeeID, InvoiceNo and TimeStamp have no DBNull check, so
-	''' a NULL in any of them throws.
+	''' EscapedSelectFields. InvoiceNo and TimeStamp have no DBNull check, so a NULL in either of them
+	''' throws.
 	''' </summary>
 	Protected Sub New(drReader As SqlDataReader)
 		m_intPhotoID = drReader(0)
-		m_intVehicleID = drReader(1)
-		m_intEmployeeID = drReader(2)
+		m_intVehicleID = If(Not drReader.IsDBNull(1), CInt(drReader(1)), CType(Nothing, Integer?))
+		m_intEmployeeID = If(Not drReader.IsDBNull(2), CInt(drReader(2)), CType(Nothing, Integer?))
 		m_intSource = If(Not drReader.IsDBNull(3), CInt(drReader(3)), CType(Nothing, Integer?))
 		m_strInvoiceNo = drReader(4)
 		m_dTimeStamp = drReader(5)
@@ -258,7 +258,7 @@ Public Class SmsPhoto
 
 	''' <summary>
 	''' An ordinal of -1 means the result set lacks that column, and the member keeps its default.
-	''' The same NULL rule applies to the four unchecked columns.
+	''' The same NULL rule applies to the two unchecked columns.
 	''' </summary>
 	Public Sub New(drReader As SqlDataReader, oOrdinals As Ordinals)
 		If oOrdinals.FieldPhotoID > -1 Then
@@ -266,11 +266,11 @@ Public Class SmsPhoto
 		End If
 
 		If oOrdinals.FieldVehicleID > -1 Then
-			m_intVehicleID = drReader(oOrdinals.FieldVehicleID)
+			m_intVehicleID = If(Not drReader.IsDBNull(oOrdinals.FieldVehicleID), CInt(drReader(oOrdinals.FieldVehicleID)), CType(Nothing, Integer?))
 		End If
 
 		If oOrdinals.FieldEmployeeID > -1 Then
-			m_intEmployeeID = drReader(oOrdinals.FieldEmployeeID)
+			m_intEmployeeID = If(Not drReader.IsDBNull(oOrdinals.FieldEmployeeID), CInt(drReader(oOrdinals.FieldEmployeeID)), CType(Nothing, Integer?))
 		End If
 
 		If oOrdinals.FieldSource > -1 Then
