@@ -24,11 +24,10 @@ Public Class DeviceTask
     End Sub
 
     Private Sub DoSync()
-        Dim atwWebsite As New CompanyApi(ApiUrl, m_ssServerSettings.CompanyApiKey, m_ssServerSettings.CompanyApiPassword)
+        Dim caWebsite As New CompanyApi(ApiUrl, m_ssServerSettings.CompanyApiKey, m_ssServerSettings.CompanyApiPassword)
 
         Dim adtApiDevices As List(Of Device)
         Dim adApiDictionary As New Dictionary(Of Integer, Device)
-        Dim dDevice As Device
 
         Dim asdSMSDevices As List(Of SmsPoDDevice)
         Dim asdSMSDictionary As New Dictionary(Of Integer, SmsPoDDevice)
@@ -38,10 +37,10 @@ Public Class DeviceTask
         Dim intDeviceRecordsUpdated As Integer
 
         LogDebug("Retrieving device list from website")
-        adtApiDevices = atwWebsite.GetDeviceList()
+        adtApiDevices = caWebsite.GetDeviceList()
         ' Keyed by DeviceID; a repeated ID keeps the last entry.
-        For Each aeApiEmployee In adtApiDevices
-            adApiDictionary(aeApiEmployee.DeviceID) = aeApiEmployee
+        For Each dApiDevice In adtApiDevices
+            adApiDictionary(dApiDevice.DeviceID) = dApiDevice
         Next
 
 

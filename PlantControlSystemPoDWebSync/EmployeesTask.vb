@@ -34,9 +34,8 @@ Public Class EmployeesTask
         Dim agcApiEmployee As Employee
         Dim aseSMSEmployeeList As New List(Of SmsEmployee)
         Dim aseSMSEmployeeDictionary As New Dictionary(Of Integer, SmsEmployee)
-        Dim aseSMSEmployee As SmsEmployee
+        Dim aueUploadEmployeeList As New List(Of Employee)
         Dim adeDeleteEmployeeList As New List(Of Employee)
-        Dim adeDeleteEmployeeList2 As New List(Of Employee)
         Dim intEmployeeRecordsInserted As Integer
         Dim intEmployeeRecordsUpdated As Integer
         Dim intEmployeeRecordsDeleted As Integer
@@ -77,17 +76,16 @@ Public Class EmployeesTask
                 'Update
                 agcApiEmployee = agcApiDictionary(aseTemp.EmployeeID)
 
-                ' Only changed employees are queued, so unchanged records are not re-sent. This
-                ' list holds the employees to upload.
+                ' Only changed employees are queued, so unchanged records are not re-sent.
                 If UpdateApiEmployee(agcApiEmployee, aseTemp) Then
-                    adeDeleteEmployeeList.Add(agcApiEmployee)
+                    aueUploadEmployeeList.Add(agcApiEmployee)
                     intEmployeeRecordsUpdated += 1
                 End If
             Else
                 'Insert
                 agcApiEmployee = CreateApiEmployee(aseTemp)
 
-                adeDeleteEmployeeList.Add(agcApiEmployee)
+                aueUploadEmployeeList.Add(agcApiEmployee)
                 intEmployeeRecordsInserted += 1
             End If
         Next
@@ -98,7 +96,7 @@ Public Class EmployeesTask
             ' inactive employees and those without a hash or salt.
             If Not aseSMSEmployeeDictionary.ContainsKey(cdeTemp.EmployeeID) Then
                 'Delete
-                adeDeleteEmployeeList2.Add(cdeTemp)
+                adeDeleteEmployeeList.Add(cdeTemp)
 
                 intEmployeeRecordsDeleted += 1
             End If
@@ -107,14 +105,14 @@ Public Class EmployeesTask
         LogDebug("Deleting employees from website")
         ' Deletes run before uploads. An exception stops the remaining calls; the next run
         ' recomputes both lists from scratch and repeats what is still outstanding.
-        For Each aceTemp In adeDeleteEmployeeList2
+        For Each aceTemp In adeDeleteEmployeeList
             LogDebug("Deleting EmployeeID {0}", aceTemp.EmployeeID)
 
             caWebsite.DeleteEmployee(aceTemp.EmployeeID)
         Next
 
         LogDebug("Uploading employees to website")
-        For Each aceTemp In adeDeleteEmployeeList
+        For Each aceTemp In aueUploadEmployeeList
             LogDebug("Uploading EmployeeID {0}: {1}", aceTemp.EmployeeID, aceTemp.Name)
             caWebsite.SaveEmployee(aceTemp)
 

@@ -31,7 +31,7 @@ Public Class GpsTask
     Private Sub DoSync()
         'Download GPS data from devices
 
-        Dim atwWebsite As New CompanyApi(ApiUrl, m_ssServerSettings.CompanyApiKey, m_ssServerSettings.CompanyApiPassword)
+        Dim caWebsite As New CompanyApi(ApiUrl, m_ssServerSettings.CompanyApiKey, m_ssServerSettings.CompanyApiPassword)
         Dim lastID As Integer
         Dim gepDownload As List(Of GpsEntry)
 
@@ -54,7 +54,7 @@ Public Class GpsTask
         Do
             LogDebug("Downloading GPS data (LastID = {0})", m_ssServerSettings.GpsTaskLastGpsDataID)
 
-            gepDownload = atwWebsite.GetNewGpsEntries(lastID, RECORD_DOWNLOAD_LIMIT)
+            gepDownload = caWebsite.GetNewGpsEntries(lastID, RECORD_DOWNLOAD_LIMIT)
 
             If gepDownload.Count > 0 Then
                 adtAllGpsData.AddRange(gepDownload)

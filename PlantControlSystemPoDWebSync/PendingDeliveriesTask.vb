@@ -52,6 +52,7 @@ Public Class PendingDeliveriesTask
         Dim intUpdates As Integer = 0
         Dim intDeletes As Integer = 0
         Dim intTotalDeletes As Integer
+        Dim intTotalUploads As Integer
 
         Dim waApi As New PoDClient.WarehouseApi(ApiUrl, m_ssServerSettings.WarehouseApiKey, m_ssServerSettings.WarehouseApiPassword)
         Dim webHashList As List(Of PoDClient.PendingDeliveryHash)
@@ -118,21 +119,20 @@ Public Class PendingDeliveriesTask
         LogDebug("Deleting {0} pending deliveries from website", pendingDeliveryIDsToDelete.Count)
         intTotalDeletes = pendingDeliveryIDsToDelete.Count
         ' Deletes run before uploads.
-        For Each l In Chunk(pendingDeliveryIDsToDelete, DELETE_BATCH_SIZE)
-            LogDebug("Deleting PendingDeliveryIDs (" & String.Join(", ", l) & ") - " & intTotalDeletes & " to go.")
-            waApi.DeletePendingDeliveryList(l)
+        For Each lstChunk In Chunk(pendingDeliveryIDsToDelete, DELETE_BATCH_SIZE)
+            LogDebug("Deleting PendingDeliveryIDs (" & String.Join(", ", lstChunk) & ") - " & intTotalDeletes & " to go.")
+            waApi.DeletePendingDeliveryList(lstChunk)
 
-            intTotalDeletes -= l.Count
+            intTotalDeletes -= lstChunk.Count
         Next
 
         'Upload orders to website
         LogDebug("Uploading {0} pending deliveries to website", webPendingDeliveriesToUpload.Count)
-        ' The variable is reused here as the count of uploads left, for the log line only.
-        intTotalDeletes = webPendingDeliveriesToUpload.Count
+        intTotalUploads = webPendingDeliveriesToUpload.Count
         For Each pendingDelivery In webPendingDeliveriesToUpload
-            LogDebug("Uploading PendingDeliveryID {0}: {1} - {2} to go.", pendingDelivery.PendingDeliveryID, pendingDelivery.CompanyName, intTotalDeletes)
+            LogDebug("Uploading PendingDeliveryID {0}: {1} - {2} to go.", pendingDelivery.PendingDeliveryID, pendingDelivery.CompanyName, intTotalUploads)
             waApi.SavePendingDelivery(pendingDelivery)
-            intTotalDeletes -= 1
+            intTotalUploads -= 1
         Next
 
         LogResult(intAdds, intUpdates, intDeletes)

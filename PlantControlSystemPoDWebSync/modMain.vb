@@ -69,9 +69,9 @@ Public Module modMain
     Private Sub RunService()
         Log.LogInfo("Running in service mode")
 
-        Dim svcPerformance As New WebSync()
+        Dim svcWebSync As New WebSync()
 
-        ServiceProcess.ServiceBase.Run(New ServiceProcess.ServiceBase() {svcPerformance})
+        ServiceProcess.ServiceBase.Run(New ServiceProcess.ServiceBase() {svcWebSync})
     End Sub
 
     Private Sub RunConfig()

@@ -7,7 +7,7 @@ Module modSignature
     Friend Function ConvertSignatureToImageBytes(abytData As Byte()) As Byte()
         Dim aptPoints As New List(Of List(Of Point))
         Dim aptCurrent As New List(Of Point)
-        Dim aptSigSize As Size
+        Dim szSigSize As Size
 
         ' A null record is replaced by a header-only record, so the result is a blank image with
         ' just the baseline.
@@ -17,8 +17,8 @@ Module modSignature
 
         ' Width and height are little-endian 16-bit values, e.g. bytes 10 02 give 16 Or (2 << 8) =
         ' 528.
-        aptSigSize.Width = abytData(0) Or CInt(abytData(1)) << 8
-        aptSigSize.Height = abytData(2) Or CInt(abytData(3)) << 8
+        szSigSize.Width = abytData(0) Or CInt(abytData(1)) << 8
+        szSigSize.Height = abytData(2) Or CInt(abytData(3)) << 8
 
         ' After the 4-byte header the data is read in 3-byte groups, one point per group.
         For X As Integer = 4 To abytData.Length - 1 Step 3
@@ -32,10 +32,10 @@ Module modSignature
             End If
             ' Both coordinates are 10 bits, e.g. bytes 05 0E 31 give x = 5 Or (2 << 8) = 517 and y
             ' = 3 Or (1 << 6) = 67.
-            Dim aptCurPoint As New Point( _
+            Dim ptCurPoint As New Point( _
                         x:=abytData(X) Or (CInt(abytData(X + 1) And &H3) << 8), _
                         y:=((abytData(X + 1) >> 2) And &H3F) Or (CInt(abytData(X + 2) And &HF) << 6))
-            aptCurrent.Add(aptCurPoint)
+            aptCurrent.Add(ptCurPoint)
         Next
 
         If aptCurrent.Count > 0 Then
@@ -43,7 +43,7 @@ Module modSignature
         End If
 
         ' A zero width or height in the header makes the Bitmap constructor throw.
-        Using bmpNew As New Bitmap(aptSigSize.Width, aptSigSize.Height, PixelFormat.Format24bppRgb)
+        Using bmpNew As New Bitmap(szSigSize.Width, szSigSize.Height, PixelFormat.Format24bppRgb)
             Using grfNew As Graphics = Graphics.FromImage(bmpNew)
                 grfNew.CompositingQuality = CompositingQuality.HighQuality
                 grfNew.CompositingMode = CompositingMode.SourceOver
