@@ -53,20 +53,20 @@ Public Class UpdatedDeliveriesTask
         LogDebug("Retrieving updated delivery counts from website")
 
         Dim intBatchSize As Integer = m_ssServerSettings.PendingDeliveriesCountUpdateBatchSize
-        ' This is a saved cursor. Each call returns the next cursor in Item1 and a batch in Item2,
+        ' This is a saved cursor. Each call returns the next cursor in LastID and a batch in Records,
         ' and fetching stops at the first empty batch. Every batch is held in memory before any
         ' database write.
         Dim intWebID As Integer = m_ssServerSettings.PendingDeliveryLastReverseUpdateID
 
-        Dim fdReverseUpdatedPendingDeliveries As (Integer, List(Of PendingDelivery))
+        Dim fdReverseUpdatedPendingDeliveries As (LastID As Integer, Records As List(Of PendingDelivery))
 
         Do
             fdReverseUpdatedPendingDeliveries = waClient.GetReverseUpdatedPendingDeliveries(intWebID, intBatchSize)
 
-            lstUpdatedDeliveries.AddRange(fdReverseUpdatedPendingDeliveries.Item2)
+            lstUpdatedDeliveries.AddRange(fdReverseUpdatedPendingDeliveries.Records)
             ' Also taken from the final empty batch, and that value is what gets saved.
-            intWebID = fdReverseUpdatedPendingDeliveries.Item1
-        Loop While fdReverseUpdatedPendingDeliveries.Item2.Count > 0
+            intWebID = fdReverseUpdatedPendingDeliveries.LastID
+        Loop While fdReverseUpdatedPendingDeliveries.Records.Count > 0
 
         LogDebug("Importing updated delivery counts to local database")
 
