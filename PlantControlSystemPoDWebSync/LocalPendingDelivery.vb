@@ -80,8 +80,8 @@ Public Class LocalPendingDelivery
     Private Sub New(drReader As SqlDataReader, oOrdinals As Ordinals, ssServerSettings As ServerSettings,
                     rGroupNameRegex As Regex)
         With drReader
-            _OrderID = CInt(.Item(oOrdinals.PendingDeliveryID))
-            Me._PendingDelivery = New PendingDelivery() With {
+            OrderID = CInt(.Item(oOrdinals.PendingDeliveryID))
+            Me.PendingDelivery = New PendingDelivery() With {
                     .PendingDeliveryID = CInt(drReader.Item(oOrdinals.PendingDeliveryID)),
                     .VehicleID = If(drReader.IsDBNull(oOrdinals.VehicleID), CType(Nothing, Integer?), CInt(drReader.Item(oOrdinals.VehicleID))),
                     .VehicleName = If(drReader.IsDBNull(oOrdinals.VehicleName), CType(Nothing, String), drReader.Item(oOrdinals.VehicleName)),
@@ -115,12 +115,12 @@ Public Class LocalPendingDelivery
         End If
         ' Exactly one vehicle column is non-NULL, chosen by UseVehicleName. The constructor
         ' accepts NULL in either.
-        Dim strPcsVehicleColumns As String = If(ssServerSettings.UseVehicleName, "NULL AS [VehicleID], v.[CarPlate] AS [VehicleName]",
+        Dim strSmsVehicleColumns As String = If(ssServerSettings.UseVehicleName, "NULL AS [VehicleID], v.[CarPlate] AS [VehicleName]",
                                                 "v.[VehicleID] AS [VehicleID], NULL AS [VehicleName]")
 
         ' The window starts at midnight three days before the server's current date. The list
         ' order follows this ORDER BY.
-        Dim strPcsDeliveriesSql As String = $"SELECT dd.[OrderID] AS [PendingDeliveryID], {strPcsVehicleColumns}, d.[DeliveryDate] AS [OrderDate], ISNULL(dd.[DeliveryPriority], 0) AS [Priority],
+        Dim strSmsDeliveriesSql As String = $"SELECT dd.[OrderID] AS [PendingDeliveryID], {strSmsVehicleColumns}, d.[DeliveryDate] AS [OrderDate], ISNULL(dd.[DeliveryPriority], 0) AS [Priority],
 ISNULL(CASE WHEN od.OrderDeliveryID IS NULL THEN c.CompanyName ELSE CASE WHEN LEN(od.OrderDeliveryCompanyName) > 0 THEN od.OrderDeliveryLastName + N', ' + od.OrderDeliveryFirstName + N' @ ' + od.OrderDeliveryCompanyName ELSE od.OrderDeliveryLastName + N', ' + od.OrderDeliveryFirstName END END, N'') AS [CompanyName],
 ISNULL(od.[OrderDeliveryAddress1] + CHAR(13) + CHAR(10) + od.[OrderDeliveryAddress2], c.[CompanyAddress]) AS [CompanyAddress], ISNULL(od.[OrderDeliveryCity], su.[SuburbName]) AS [SuburbName],
 ISNULL(od.[OrderDeliveryState], st.[StateName]) AS [StateName], ISNULL(od.[OrderDeliveryPostcode], su.[SuburbPostcode]) AS [Postcode], ISNULL(dd.[DeliveryInstructions], N'') AS [Instructions],
@@ -141,7 +141,7 @@ ORDER BY d.[DeliveryDate], d.[VehicleID], dd.[DeliveryPriority]"
         ' Deliveries come from the SMS database, and items come from the PCS database.
         Using scConnection As New SqlConnection(ssServerSettings.SmsConnectionString)
             scConnection.Open()
-            lstLocalPendingDeliveries = LoadFromSql(strPcsDeliveriesSql, ssServerSettings, rGroupNameRegex, scConnection, Nothing)
+            lstLocalPendingDeliveries = LoadFromSql(strSmsDeliveriesSql, ssServerSettings, rGroupNameRegex, scConnection, Nothing)
             scConnection.Close()
         End Using
         Using scConnection As New SqlConnection(ssServerSettings.PcsConnectionString)

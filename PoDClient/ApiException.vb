@@ -24,8 +24,7 @@ Public Class ApiExceptionInternalServerError
     Public ReadOnly Property Type As String
     Friend Sub New(strType As String, strMessage As String)
         MyBase.New(strMessage)
-        ' Type is a ReadOnly auto-property, so it can only be set here through its backing field.
-        Me._Type = strType
+        Me.Type = strType
     End Sub
 
 End Class
