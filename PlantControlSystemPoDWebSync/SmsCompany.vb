@@ -1,14 +1,10 @@
-Imports ACL
 Imports Valtatia.Logging
 Imports System.Data.SqlClient
-Imports Valtatia.Utility.ExtensionMethods
 Imports System.ComponentModel
 Imports System
 Imports System.Data
 Imports System.Collections.Generic
 Imports Newtonsoft.Json.Linq
-Imports Existco
-Imports Existco.Logging
 
 Partial Public Class SmsCompany
     Implements System.ComponentModel.INotifyPropertyChanged
