@@ -2298,17 +2298,17 @@ Partial Public Class SmsOrder
 	End Function
 
 	Protected Shared Function CreateSelect(astrWhere As String(), aspParams As SqlClient.SqlParameter(), astrSort As String(), intLimit As Integer, scConnection As SqlClient.SqlConnection, stTransaction As SqlClient.SqlTransaction) As SqlClient.SqlCommand
-		Dim SQL_SELECT_TOP As String = "SELECT "
+		Dim strSelect As String = "SELECT "
 		' Any negative limit means no TOP. A limit of 0 gives TOP (0) and returns no rows. A limit
 		' of 10 gives "SELECT TOP (10) ".
 		If intLimit >= 0 Then
-			SQL_SELECT_TOP = "SELECT TOP (" & intLimit & ") "
+			strSelect = "SELECT TOP (" & intLimit & ") "
 		End If
 		' Same columns as #Source without its two helper columns. A new table column needs adding
 		' here, in both merge definitions and in the insert.
 		Const SQL_SELECT_COLUMNS As String = "[OrderID], [EmployeeID], [OrderedDate], [OrderInstructions], [OrderPackaged], [OrderPickup], [OrderCheckoutDate], [OrderInactive], [OrderNo], [OrderHalfPackaged], [CompanyID], [OrderNote], [OrderDelivery], [OrderAccountID], [OrderReady], [OrderExported], [OrderHookCount], [OrderCartonCount], [OrderSlip], [OrderLockDateTime], [OrderLocked], [OrderUploaded], [OrderUpdatePackedDate], [OrderItemsOrdered], [OrderItemsPicked], [OrderTotal], [CreditInvoiceNum], [CreditNote], [CreditReasonID], [SalesRepID], [FreightCompanyID], [OrderDiscount], [OrdersLocationID], [OrderPrinted], [OrderExportedDate], [OrderSource], [OrderTotalInc], [OrderCreditID], [OrderFreshCarton], [OrderFrozenCarton], [OrderPalletCount], [OrderIsFromStore], [OrderCreatedSource], [OrderIsSync], [OrderExportedProDoc], [OrderExportedDateProDoc], [OrderExportedSalesForce], [OrderExportedDateSalesForce], [OrderFirstPrintedDateTime], [SalesForceOrderSFID], [IsGroupInvoicing], [OrderMYOBInv], [OrderRemoteID], [OrderCompanyDiscount], [OrderPrintedDate], [OrderWeightPicked], [OrderPurchaseOrderNo], [OrderConNoteNo], [OrderPOAUploaded], [OrderASNUploaded], [OrderEmailedDate], [OrderUpdatedDate], [OrderCurrencyCode], [OrderExchangeRate], [OrderExchangeRateDate], [OrderExchangeRateDealNumber], [OrderExchangeRateLocked], [OrderPOReceiveConfirmed], [OrderProcessed], [OrderProcessedDate], [OrderEmailed], [OrderASNNumber], [IncotermID], [OrderEmailNotified], [OrderEmailNotifiedDate], [OrderApplyFreight], [OrderBuyerCode], [OrderSupplierCode], [OrderShipToDCCode], [OrderVersionNo], [OrderDeliveryDate], [OrderLockMachine], [OrderLockBy], [PaymentTermID], [OrderCreditDays]"
 		Const SQL_FROM_TABLE As String = "FROM [Orders]"
-		Dim strSql As String = SQL_SELECT_TOP & SQL_SELECT_COLUMNS & vbNewLine & SQL_FROM_TABLE
+		Dim strSql As String = strSelect & SQL_SELECT_COLUMNS & vbNewLine & SQL_FROM_TABLE
 		If astrWhere IsNot Nothing AndAlso astrWhere.Length > 0 Then
 			strSql &= vbNewLine & "WHERE (" & String.Join(")" & vbNewLine & "AND (", astrWhere) & ")"
 		End If

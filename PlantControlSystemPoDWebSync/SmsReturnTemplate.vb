@@ -584,14 +584,14 @@ Public Shared ReadOnly EscapedSelectFields() As String = {
 		' positions. ProcessMerge uses this number to write each generated ID back to the right
 		' object. The fourth record uploaded gets index 3 and receives the ID from the output row
 		' carrying 3.
-		Const TEMP As String = _
+		Const SQL As String = _
 		"CREATE TABLE [#Source] (" & _
 		"[ReturnTemplateID] INT, " & _
 		"[ReturnTemplateText] VARCHAR(MAX), " & _
 		"[__RecordIndex__] BIGINT IDENTITY(0, 1), " & _
 		"[__MODIFIED__] BIT NOT NULL)"
 
-		Using oCommand As New SqlCommand(TEMP, scConnection, stTransaction)
+		Using oCommand As New SqlCommand(SQL, scConnection, stTransaction)
 
 			oCommand.CommandTimeout = SQLTIMEOUT
 			oCommand.ExecuteNonQuery
@@ -602,11 +602,11 @@ Public Shared ReadOnly EscapedSelectFields() As String = {
 
 	Protected Shared Sub CreateDeleteSourceTempTable (scConnection As SqlConnection, stTransaction As SqlTransaction)
 
-		Const TEMP As String = _
+		Const SQL As String = _
 		"CREATE TABLE [#Source] (" & _
 		"[ReturnTemplateID] INT)"
 
-		Using oCommand As New SqlCommand(TEMP, scConnection, stTransaction)
+		Using oCommand As New SqlCommand(SQL, scConnection, stTransaction)
 
 			oCommand.CommandTimeout = SQLTIMEOUT
 			oCommand.ExecuteNonQuery
@@ -617,9 +617,9 @@ Public Shared ReadOnly EscapedSelectFields() As String = {
 
 	Protected Shared Sub DropSourceTempTable (scConnection As SqlConnection, stTransaction As SqlTransaction)
 
-		Const TEMP As String = "DROP TABLE [#Source]"
+		Const SQL As String = "DROP TABLE [#Source]"
 
-		Using oCommand As New SqlCommand(TEMP, scConnection, stTransaction)
+		Using oCommand As New SqlCommand(SQL, scConnection, stTransaction)
 
 			oCommand.CommandTimeout = SQLTIMEOUT
 			oCommand.ExecuteNonQuery
@@ -1144,14 +1144,14 @@ Public Shared ReadOnly EscapedSelectFields() As String = {
 
 	Protected Shared Async Function CreateMergeSourceTempTableAsync(scConnection As SqlConnection, stTransaction As SqlTransaction) As Task
 
-		Const TEMP As String = _
+		Const SQL As String = _
 		"CREATE TABLE [#Source] (" & _
 		"[ReturnTemplateID] INT, " & _
 		"[ReturnTemplateText] VARCHAR(MAX), " & _
 		"[__RecordIndex__] BIGINT IDENTITY(0, 1), " & _
 		"[__MODIFIED__] BIT NOT NULL)"
 
-		Using oCommand As New SqlCommand(TEMP, scConnection, stTransaction)
+		Using oCommand As New SqlCommand(SQL, scConnection, stTransaction)
 
 			oCommand.CommandTimeout = SQLTIMEOUT
 			Await oCommand.ExecuteNonQueryAsync
@@ -1162,11 +1162,11 @@ Public Shared ReadOnly EscapedSelectFields() As String = {
 
 	Protected Shared Async Function CreateDeleteSourceTempTableAsync(scConnection As SqlConnection, stTransaction As SqlTransaction) As Task
 
-		Const TEMP As String = _
+		Const SQL As String = _
 		"CREATE TABLE [#Source] (" & _
 		"[ReturnTemplateID] INT)"
 
-		Using oCommand As New SqlCommand(TEMP, scConnection, stTransaction)
+		Using oCommand As New SqlCommand(SQL, scConnection, stTransaction)
 
 			oCommand.CommandTimeout = SQLTIMEOUT
 			Await oCommand.ExecuteNonQueryAsync
@@ -1177,9 +1177,9 @@ Public Shared ReadOnly EscapedSelectFields() As String = {
 
 	Protected Shared Async Function DropSourceTempTableAsync(scConnection As SqlConnection, stTransaction As SqlTransaction) As Task
 
-		Const TEMP As String = "DROP TABLE [#Source]"
+		Const SQL As String = "DROP TABLE [#Source]"
 
-		Using oCommand As New SqlCommand(TEMP, scConnection, stTransaction)
+		Using oCommand As New SqlCommand(SQL, scConnection, stTransaction)
 
 			oCommand.CommandTimeout = SQLTIMEOUT
 			Await oCommand.ExecuteNonQueryAsync
