@@ -48,32 +48,31 @@ Public Class DatabaseUpgrade
     ''' schema.
     ''' </summary>
     Private Shared Function PerformDatabaseUpgrade(scConnection As SqlConnection, strXmlResourceName As String) As Integer
-        Dim List As New List(Of String)
-        Dim Database As Database
+        Dim lstScripts As New List(Of String)
+        Dim dbSchema As Database
         ' The resource name is the namespace prefix plus the file name, so the XML must be
         ' embedded under that name.
         Using stream As Stream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("PlantControlSystemPoDWebSync." & strXmlResourceName)
-            Database = Schema.LoadSchema(stream)
+            dbSchema = Schema.LoadSchema(stream)
         End Using
 
-        Using Transaction As SqlTransaction = scConnection.BeginTransaction
+        Using stTransaction As SqlTransaction = scConnection.BeginTransaction
             Try
                 ' The current schema is read and every statement is run inside one transaction, so
                 ' a failure in any statement rolls back all of them.
-                Dim ActionsList As List(Of String) = Schema.GenerateUpgradeScripts(Schema.GetDatabaseSchema(scConnection, Transaction, Database), Database, List)
-                Dim ActionCount As Integer = ActionsList.Count
-                For Index As Integer = 0 To ActionsList.Count - 1
-                    Using SqlCommand As New SqlClient.SqlCommand(ActionsList(Index), scConnection, Transaction)
+                Dim ActionsList As List(Of String) = Schema.GenerateUpgradeScripts(Schema.GetDatabaseSchema(scConnection, stTransaction, dbSchema), dbSchema, lstScripts)
+                For intIndex As Integer = 0 To ActionsList.Count - 1
+                    Using scCommand As New SqlClient.SqlCommand(ActionsList(intIndex), scConnection, stTransaction)
                         ' 300 seconds allows five minutes per statement; the SqlCommand default is
                         ' 30.
-                        SqlCommand.CommandTimeout = 300
-                        SqlCommand.ExecuteNonQuery()
+                        scCommand.CommandTimeout = 300
+                        scCommand.ExecuteNonQuery()
                     End Using
                 Next
-                Transaction.Commit()
-                Return ActionCount
+                stTransaction.Commit()
+                Return ActionsList.Count
             Catch ex As Exception
-                Transaction.Rollback()
+                stTransaction.Rollback()
                 Throw
             End Try
         End Using
@@ -89,14 +88,14 @@ Public Class DatabaseUpgrade
             Dim strSQL As String = "SELECT [fldConfigValue]" & vbNewLine & _
                                    "FROM [Config]" & vbNewLine & _
                                    "WHERE [fldConfigKey] = 'ProofOfDeliverySyncVersion'"
-            Using SqlCommand As New SqlClient.SqlCommand(strSQL, scConnection)
-                Using Reader As SqlClient.SqlDataReader = SqlCommand.ExecuteReader
+            Using scCommand As New SqlClient.SqlCommand(strSQL, scConnection)
+                Using drReader As SqlClient.SqlDataReader = scCommand.ExecuteReader
                     Try
-                        If Reader.Read Then
-                            vVersion = Version.Parse(CStr(Reader.Item(0)))
+                        If drReader.Read Then
+                            vVersion = Version.Parse(CStr(drReader.Item(0)))
                         End If
                     Finally
-                        Reader.Close()
+                        drReader.Close()
                     End Try
                 End Using
             End Using
@@ -112,9 +111,9 @@ Public Class DatabaseUpgrade
                                "SET [fldConfigValue] = @Value" & vbNewLine & _
                                "WHERE [fldConfigKey] = 'ProofOfDeliverySyncVersion'"
         Dim iAffectedRows As Integer
-        Using SqlCommand As New SqlClient.SqlCommand(strSQL, scConnection)
-            SqlCommand.Parameters.Add("@Value", SqlDbType.NVarChar).Value = vVersion.ToString
-            iAffectedRows = SqlCommand.ExecuteNonQuery
+        Using scCommand As New SqlClient.SqlCommand(strSQL, scConnection)
+            scCommand.Parameters.Add("@Value", SqlDbType.NVarChar).Value = vVersion.ToString
+            iAffectedRows = scCommand.ExecuteNonQuery
         End Using
 
         ' Update first and insert only when no row matched, so the key is not added again on each
@@ -122,9 +121,9 @@ Public Class DatabaseUpgrade
         If iAffectedRows = 0 Then
             strSQL = "INSERT INTO [Config] ([fldConfigKey], [fldConfigValue])" & vbNewLine & _
                      "VALUES ('ProofOfDeliverySyncVersion', @Value)"
-            Using SqlCommand As New SqlClient.SqlCommand(strSQL, scConnection)
-                SqlCommand.Parameters.Add("@Value", SqlDbType.NVarChar).Value = vVersion.ToString
-                SqlCommand.ExecuteNonQuery()
+            Using scCommand As New SqlClient.SqlCommand(strSQL, scConnection)
+                scCommand.Parameters.Add("@Value", SqlDbType.NVarChar).Value = vVersion.ToString
+                scCommand.ExecuteNonQuery()
             End Using
         End If
     End Sub

@@ -202,16 +202,16 @@ Public Class SyncServiceDaemon
     ''' task types give 6 tasks.
     ''' </summary>
     Private Sub StartServerEntry(ssServerSettings As ServerSettings)
-        For Each ttService In TaskBase.GetServiceTasks()
-            Dim lsTask As TaskBase = TaskBase.Create(ttService)
+        For Each tTask In TaskBase.GetServiceTasks()
+            Dim tbTask As TaskBase = TaskBase.Create(tTask)
 
-            lsTask.Init(ssServerSettings)
+            tbTask.Init(ssServerSettings)
 
             ' Added before InitSchedule runs, so a task whose schedule fails to start is still
             ' disposed by TryStart's cleanup.
-            m_lstTasks.Add(lsTask)
+            m_lstTasks.Add(tbTask)
 
-            lsTask.InitSchedule()
+            tbTask.InitSchedule()
         Next
     End Sub
 End Class
