@@ -88,7 +88,7 @@ Public Class LocalPendingDelivery
                     .OrderDate = CDate(drReader.Item(oOrdinals.OrderDate)),
                     .Priority = CInt(drReader.Item(oOrdinals.Priority)),
                     .CompanyName = CStr(drReader.Item(oOrdinals.CompanyName)),
-                    .DeliveryAddress = CompositAddress(CStr(drReader.Item(oOrdinals.CompanyAddress)), CStr(drReader.Item(oOrdinals.SuburbName)),
+                    .DeliveryAddress = CompositeAddress(CStr(drReader.Item(oOrdinals.CompanyAddress)), CStr(drReader.Item(oOrdinals.SuburbName)),
                                                        CStr(drReader.Item(oOrdinals.StateName)), CStr(drReader.Item(oOrdinals.Postcode))),
                     .Instructions = CStr(drReader.Item(oOrdinals.Instructions)),
                     .OrderNumber = CStr(drReader.Item(oOrdinals.OrderNumber)),
@@ -289,7 +289,7 @@ ORDER BY t.[fldTransactionID]"
     End Function
 
     
-    Private Shared Function CompositAddress(strAddress As String, strSuburb As String, strState As String, strPostcode As String) As String
+    Private Shared Function CompositeAddress(strAddress As String, strSuburb As String, strState As String, strPostcode As String) As String
         ' Suburb, state and postcode are separated by two spaces, for example "1 Main St" CrLf
         ' "Town  ST  1000".
         Return strAddress & vbCrLf & strSuburb & "  " & strState & "  " & strPostcode
